@@ -1,0 +1,28 @@
+Imports System.ComponentModel
+Imports System.Windows
+
+Namespace BKSpotLight
+''' <summary>
+''' Holds the spotlight centre that the ellipse geometry binds to.
+''' </summary>
+Friend Class SpotLightMoudle
+    Implements INotifyPropertyChanged
+
+    Private _circleCenter As Point
+
+    Public Property CircleCenter As Point
+        Get
+            Return _circleCenter
+        End Get
+        Set(value As Point)
+            _circleCenter = value
+            ' Raised on every set, even when the point is unchanged.
+            RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("CircleCenter"))
+        End Set
+    End Property
+
+    Public Event PropertyChanged As PropertyChangedEventHandler Implements INotifyPropertyChanged.PropertyChanged
+
+
+End Class
+End Namespace
