@@ -6,7 +6,7 @@ Imports System.Threading
 Imports System.Windows
 Imports System.Windows.Data
 
-Imports BKCommon
+Imports Library.Common
 
 Namespace MouseSpotlight
 Partial Public NotInheritable Class SpotlightWindow
@@ -49,7 +49,7 @@ Partial Public NotInheritable Class SpotlightWindow
         ShowInTaskbar = False
 
         isShown = True
-        _dpi = MyScreen.GetDpi
+        _dpi = BKScreen.GetDpi
 
         Me.DataContext = _viewModel
 
@@ -66,12 +66,12 @@ Partial Public NotInheritable Class SpotlightWindow
     ''' </summary>
     Private Sub RefreshMousePosition()
         Do While isShown
-            _viewModel.CircleCenter = New Point(MyScreen.GetMouseX / _dpi, MyScreen.GetMouseY / _dpi)
+            _viewModel.CircleCenter = New Point(BKScreen.GetMouseX / _dpi, BKScreen.GetMouseY / _dpi)
             Thread.Sleep(10)
         Loop
     End Sub
 
-    Private _viewModel As New SpotlightViewModel
+    Private _viewModel As New BKSpotLight.SpotLightMoudle
 
     ''' <summary>
     ''' Only processes sharing this process name count, and the current one is always excluded.

@@ -3,16 +3,16 @@ Imports System.ComponentModel
 Namespace My
     <HideModuleName()>
     Friend Module MyWpfExtension
-        Private _computer As New InstanceHolder(Of Devices.Computer)
-        Private _user As New InstanceHolder(Of ApplicationServices.User)
-        Private _windows As New InstanceHolder(Of MyWindows)
-        Private _log As New InstanceHolder(Of Logging.Log)
+        Private _computer As New ThreadSafeObjectProvider(Of Devices.Computer)
+        Private _user As New ThreadSafeObjectProvider(Of ApplicationServices.User)
+        Private _windows As New ThreadSafeObjectProvider(Of MyWindows)
+        Private _log As New ThreadSafeObjectProvider(Of Logging.Log)
 
-        Friend ReadOnly Property Application() As AppShell
+        Friend ReadOnly Property Application() As BKSpotLight.Application
             Get
                 ' Returns Nothing while no WPF application is running, and throws
-                ' InvalidCastException if the running application is not an AppShell.
-                Return CType(System.Windows.Application.Current, AppShell)
+                ' InvalidCastException if the running application is not a BKSpotLight.Application.
+                Return CType(System.Windows.Application.Current, BKSpotLight.Application)
             End Get
         End Property
 

@@ -10,7 +10,7 @@ Partial Public NotInheritable Class MainWindow
     <DllImport("user32.dll", EntryPoint:="ShowWindowAsync")>
     Private Shared Function ShowWindowAsync(ByVal hWnd As IntPtr, ByVal nCmdShow As Integer) As Boolean
     End Function
-    Private _vm As New CircleViewModel
+    Private _vm As New BKSpotLight.SpotLightMoudle
     Private _processCount As Integer = 0
     Private _scale As Double = 1.0
     Sub New()
