@@ -21,6 +21,15 @@ Friend Class SpotLightMoudle
         End Set
     End Property
 
+    ''' <summary>
+    ''' The items the overlay's ItemsControl draws: this module alone.
+    ''' </summary>
+    Public ReadOnly Property Points As SpotLightMoudle()
+        Get
+            Return {Me}
+        End Get
+    End Property
+
     Public Event PropertyChanged As PropertyChangedEventHandler Implements INotifyPropertyChanged.PropertyChanged
 
 
