@@ -59,9 +59,9 @@ Namespace My
 
             <DebuggerHidden()>
             Private Shared Function Create__Instance__(Of T As {New, System.Windows.Window})(ByVal instance As T) As T
-                ' Nothing means there is no cached window yet. The type is recorded before
-                ' construction, so a constructor that asks for its own default window throws
-                ' instead of recursing without end.
+                ' Nothing means there is no cached window yet. The type is recorded while the
+                ' window is constructed, so a constructor that asks for its own default window
+                ' throws instead of recursing without end.
                 If instance Is Nothing Then
                     If _windowBeingCreated IsNot Nothing Then
                         If _windowBeingCreated.ContainsKey(GetType(T)) Then
@@ -71,7 +71,11 @@ Namespace My
                         _windowBeingCreated = New Hashtable()
                     End If
                     _windowBeingCreated.Add(GetType(T), Nothing)
-                    Return New T()
+                    Try
+                        Return New T()
+                    Finally
+                        _windowBeingCreated.Remove(GetType(T))
+                    End Try
                 Else
                     Return instance
                 End If
