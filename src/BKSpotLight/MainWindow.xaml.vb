@@ -103,7 +103,7 @@ Public Class MainWindow
 
         For Each process As Process In Process.GetProcessesByName(current.ProcessName)
             If process.Id <> current.Id Then
-                If Reflection.Assembly.GetExecutingAssembly().Location = current.MainModule.FileName Then
+                If Reflection.Assembly.GetExecutingAssembly().Location = process.MainModule.FileName Then
                     processes.Add(process)
                 End If
             End If

@@ -84,7 +84,7 @@ Partial Public NotInheritable Class SpotlightWindow
 
         For Each p In listProcess
             If p.Id <> currentProcess.Id Then
-                If Assembly.GetExecutingAssembly.Location = currentProcess.MainModule.FileName Then
+                If Assembly.GetExecutingAssembly.Location = p.MainModule.FileName Then
                     list_result.Add(p)
                 End If
             End If

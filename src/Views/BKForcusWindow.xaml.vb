@@ -75,7 +75,7 @@ Partial Public NotInheritable Class MainWindow
         Dim matchList = Process.GetProcessesByName(currentProcess.ProcessName)
         For Each candidate In matchList
             If candidate.Id <> currentProcess.Id Then
-                If Assembly.GetExecutingAssembly().Location = currentProcess.MainModule.FileName Then
+                If Assembly.GetExecutingAssembly().Location = candidate.MainModule.FileName Then
                     match.Add(candidate)
                 End If
             End If
