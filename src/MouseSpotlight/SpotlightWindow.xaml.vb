@@ -23,11 +23,11 @@ Partial Public NotInheritable Class SpotlightWindow
         ' 此调用是设计器所必需的。
         InitializeComponent()
         ' 在 InitializeComponent() 调用之后添加任何初始化。
-        Dim listBKQxConn = getListBKQxConn()
+        Dim existProcess = GetExistProcess()
         ' Another running copy makes this launch a toggle: the other copies are killed and this
         ' one exits before any window is shown.
-        If listBKQxConn.Count > 0 Then
-            For Each p In listBKQxConn
+        If existProcess.Count > 0 Then
+            For Each p In existProcess
                 p.Kill()
             Next
             Environment.Exit(1)
@@ -76,7 +76,7 @@ Partial Public NotInheritable Class SpotlightWindow
     ''' <summary>
     ''' Only processes sharing this process name count, and the current one is always excluded.
     ''' </summary>
-    Private Shared Function getListBKQxConn() As List(Of Process)
+    Private Shared Function GetExistProcess() As List(Of Process)
         Dim list_result As New List(Of Process)
 
         Dim currentProcess As Process = Process.GetCurrentProcess()

@@ -15,7 +15,7 @@ Partial Public NotInheritable Class MainWindow
     Private _scale As Double = 1.0
     Sub New()
         InitializeComponent()
-        Dim processes = GetEvsAlternatorProcess()
+        Dim processes = GetExistProcess()
         ' If any matching copy is running, all of them are killed and this process exits too, with
         ' code 1.
         If processes.Count > 0 Then
@@ -69,7 +69,7 @@ Partial Public NotInheritable Class MainWindow
         End While
     End Sub
 
-    Private Shared Function GetEvsAlternatorProcess() As List(Of Process)
+    Private Shared Function GetExistProcess() As List(Of Process)
         Dim currentProcess = Process.GetCurrentProcess()
         Dim match As New List(Of Process)
         Dim matchList = Process.GetProcessesByName(currentProcess.ProcessName)
