@@ -80,9 +80,7 @@ Partial Public NotInheritable Class SpotlightWindow
         Dim list_result As New List(Of Process)
 
         Dim currentProcess As Process = Process.GetCurrentProcess()
-        Dim listProcess = Process.GetProcessesByName(currentProcess.ProcessName).ToList
-
-        For Each p In listProcess
+        For Each p In Process.GetProcessesByName(currentProcess.ProcessName)
             If p.Id <> currentProcess.Id Then
                 If Assembly.GetExecutingAssembly.Location = p.MainModule.FileName Then
                     list_result.Add(p)

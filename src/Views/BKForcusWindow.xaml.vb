@@ -72,8 +72,7 @@ Partial Public NotInheritable Class MainWindow
     Private Shared Function GetExistProcess() As List(Of Process)
         Dim currentProcess = Process.GetCurrentProcess()
         Dim match As New List(Of Process)
-        Dim matchList = Process.GetProcessesByName(currentProcess.ProcessName)
-        For Each candidate In matchList
+        For Each candidate In Process.GetProcessesByName(currentProcess.ProcessName)
             If candidate.Id <> currentProcess.Id Then
                 If Assembly.GetExecutingAssembly().Location = candidate.MainModule.FileName Then
                     match.Add(candidate)
