@@ -22,20 +22,20 @@ Partial Public NotInheritable Class MainWindow
             For Each processOne In processes
                 processOne.Kill()
             Next
-            Environment.[Exit](1)
+            Environment.Exit(1)
         End If
 
         ' Command() is the raw argument text. An empty value means the process was not started by
         ' the launcher.
         If Command().Length = 0 Then
             Library.Common.CToast.Alert("E4PIARE8GMI8U3BW", "[unreadable]")
-            Environment.[Exit](1)
+            Environment.Exit(1)
         Else
             ' The whole argument string must exactly equal the decoded token followed by AppV. Any
             ' extra or missing text fails the check.
             If Command() <> Library.Common.Encry.BKDecry("BRVCK8HU5QMQ") & Library.Common.Info.AppV Then
                 Library.Common.CToast.Alert("E4PIARE8GMI8U3BW", "[unreadable]")
-                Environment.[Exit](1)
+                Environment.Exit(1)
             End If
         End If
 
